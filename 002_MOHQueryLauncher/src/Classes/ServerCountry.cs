@@ -1,0 +1,8 @@
+namespace MOHQueryLauncher.Classes
+{
+    public class ServerCountry
+    {
+        public string IPandPort { get; set; }
+        public string Country { get; set; }
+    }
+}
