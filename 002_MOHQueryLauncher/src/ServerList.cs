@@ -1652,6 +1652,10 @@ namespace MOHQueryLauncher
                         this.skipIntro = 1;
                         this.launchParams += "+set cl_playintro 0 +set ui_console 1 ";
                     }
+                    else
+                    {
+                        this.skipIntro = 0;
+                    }
                     if (this.insideArrayBounds(2, array) && array[2] != string.Empty && array[2] != null && Convert.ToInt32(array[2]) >= 5)
                     {
                         this.timerCurrentMinutes = Convert.ToInt32(array[2]);
@@ -1716,6 +1720,10 @@ namespace MOHQueryLauncher
                     if (this.insideArrayBounds(10, array) && array[10] != string.Empty && array[10] != null && Convert.ToInt32(array[10]) == 1)
                     {
                         this.useQTracker = 1;
+                    }
+                    else
+                    {
+                        this.useQTracker = 0;
                     }
                     if (this.insideArrayBounds(11, array) && array[11] != string.Empty && array[11] != null)
                     {
