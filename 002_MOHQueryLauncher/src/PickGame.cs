@@ -126,7 +126,6 @@ namespace MOHQueryLauncher
 
         private void cancelButton_Click(object sender, EventArgs e)
         {
-            this.serverList.selectedGameToLaunch = "";
             base.DialogResult = DialogResult.Cancel;
             base.Close();
         }

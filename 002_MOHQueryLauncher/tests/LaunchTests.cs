@@ -97,9 +97,9 @@ namespace MOHQueryLauncher.Tests
         {
             using (Sandbox sandbox = new Sandbox())
             using (ServerList serverList = sandbox.NewServerList())
-            using (PickGame pickGame = new PickGame(serverList))
             {
                 serverList.selectedGameToLaunch = ServerList.AA;
+                PickGame pickGame = new PickGame(serverList);
                 pickGame.Show();
                 UI.Find<Button>(pickGame, "cancelButton").PerformClick();
                 Assert.Equal("", serverList.selectedGameToLaunch);
