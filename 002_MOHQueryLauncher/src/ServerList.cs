@@ -1267,8 +1267,8 @@ namespace MOHQueryLauncher
             MessageBox.Show("Unable to find an exact binary match for server type. Please pick the game you want to try launching.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Hand);
             if (this.promptedForGame == 0)
             {
-                this.promptForGame(ConnectTo);
                 this.promptedForGame = 1;
+                this.promptForGame(ConnectTo);
             }
         }
 

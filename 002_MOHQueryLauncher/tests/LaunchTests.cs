@@ -93,6 +93,31 @@ namespace MOHQueryLauncher.Tests
         }
 
         [Fact]
+        public void APickedGameThatIsAlsoMissingIsNotOfferedAgain()
+        {
+            using (Sandbox sandbox = new Sandbox())
+            using (ServerList serverList = GameFolderServerList(sandbox))
+            {
+                serverList.mohBrInstalledCB.Checked = true;
+                UI.ShowServers(serverList, UI.Server("203.0.113.1:12203", "A", ServerList.BT, "US"));
+
+                int picks = 0;
+                UI.AnswerModals(() => UI.ClickCell(serverList, serverList.joinColumn, 0), dialog =>
+                {
+                    if (dialog is PickGame)
+                    {
+                        picks++;
+                        UI.Find<Button>(dialog, picks == 1 ? "okButton" : "cancelButton").PerformClick();
+                        return;
+                    }
+                    dialog.Close();
+                });
+
+                Assert.Equal(1, picks);
+            }
+        }
+
+        [Fact]
         public void CancelledPickGameChoosesNothing()
         {
             using (Sandbox sandbox = new Sandbox())
