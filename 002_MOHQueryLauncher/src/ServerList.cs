@@ -1419,7 +1419,10 @@ namespace MOHQueryLauncher
                     {
                         if (this.gameToQueryOnly == ALL || mOHAAServer.Version == this.gameToQueryOnly)
                         {
-                            this.MOHAAServers.Add(mOHAAServer);
+                            lock (_syncObject)
+                            {
+                                this.MOHAAServers.Add(mOHAAServer);
+                            }
                             this.AddToTotalPlayersOnline(mOHAAServer.NumPlayers);
                             this.AddServerRecordDataGrid(mOHAAServer);
                         }
@@ -1428,7 +1431,10 @@ namespace MOHQueryLauncher
                     {
                         if (this.gameToQueryOnly == string.Empty)
                         {
-                            this.MOHAAServers.Add(mOHAAServer);
+                            lock (_syncObject)
+                            {
+                                this.MOHAAServers.Add(mOHAAServer);
+                            }
                             this.AddToTotalPlayersOnline(mOHAAServer.NumPlayers);
                             this.AddServerRecordDataGrid(mOHAAServer);
                         }
@@ -1450,7 +1456,10 @@ namespace MOHQueryLauncher
                             {
                                 if (this.gameToQueryOnly == ALL || mOHAAServer2.Version == this.gameToQueryOnly)
                                 {
-                                    this.MOHAAServers.Add(mOHAAServer2);
+                                    lock (_syncObject)
+                                    {
+                                        this.MOHAAServers.Add(mOHAAServer2);
+                                    }
                                     this.AddToTotalPlayersOnline(mOHAAServer2.NumPlayers);
                                     this.AddServerRecordDataGrid(mOHAAServer2);
                                 }
@@ -1459,7 +1468,10 @@ namespace MOHQueryLauncher
                             {
                                 if (this.gameToQueryOnly == string.Empty)
                                 {
-                                    this.MOHAAServers.Add(mOHAAServer2);
+                                    lock (_syncObject)
+                                    {
+                                        this.MOHAAServers.Add(mOHAAServer2);
+                                    }
                                     this.AddToTotalPlayersOnline(mOHAAServer2.NumPlayers);
                                     this.AddServerRecordDataGrid(mOHAAServer2);
                                 }
