@@ -2211,9 +2211,13 @@ namespace MOHQueryLauncher
                     MOHAAServer.Version = string.Empty;
                 }
                 MOHAAServer.Ping = Convert.ToInt32(PingTimeAverage(MOHAAServer.ServerIP, 4));
-                var query = (from c in this.ServerCountries 
-                             where c.IPandPort == MOHAAServer.ServerIPAndPort 
-                             select c).FirstOrDefault();
+                ServerCountry query;
+                lock (_syncObject)
+                {
+                    query = (from c in this.ServerCountries 
+                                 where c.IPandPort == MOHAAServer.ServerIPAndPort 
+                                 select c).FirstOrDefault();
+                }
                 if (query != null && !string.IsNullOrEmpty(query.Country) && query.Country != "unknown")
                 {
                     MOHAAServer.ServerCountry = query.Country;
@@ -2227,11 +2231,14 @@ namespace MOHQueryLauncher
                     }
                     if (MOHAAServer.ServerCountry != "unknown")
                     {
-                        this.ServerCountries.Add(new ServerCountry
+                        lock (_syncObject)
                         {
-                            Country = MOHAAServer.ServerCountry,
-                            IPandPort = MOHAAServer.ServerIPAndPort 
-                        });
+                            this.ServerCountries.Add(new ServerCountry
+                            {
+                                Country = MOHAAServer.ServerCountry,
+                                IPandPort = MOHAAServer.ServerIPAndPort 
+                            });
+                        }
                     }
                 }
                 return MOHAAServer;
