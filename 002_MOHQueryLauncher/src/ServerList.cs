@@ -3362,7 +3362,7 @@ namespace MOHQueryLauncher
                     else
                     {
                         num3++;
-                        Process.Start("http://updates.example/files/mohaa/MOHQueryInstaller.exe");
+                        Process.Start("https://updates.example/files/mohaa/MOHQueryInstaller.exe");
                         MessageBox.Show("Closing Medal of Honor Query Launcher to ensure successful reinstallation of the newer version. Please reinstall before relaunching this application.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                         base.Close();
                     }
@@ -3462,7 +3462,7 @@ namespace MOHQueryLauncher
             try
             {
                 WebClientTimeout webClientTimeout = new WebClientTimeout(2000);
-                Stream stream = webClientTimeout.OpenRead("http://updates.example/files/mohaa/mohquery/latest.txt");
+                Stream stream = webClientTimeout.OpenRead("https://updates.example/files/mohaa/mohquery/latest.txt");
                 using (StreamReader streamReader = new StreamReader(stream))
                 {
                     result = streamReader.ReadToEnd();
