@@ -1115,6 +1115,7 @@ namespace MOHQueryLauncher
                                 if (spw.DialogResult != DialogResult.Cancel)
                                 {
                                     this.startMOHAA(rowIndex);
+                                    this.lastUsedPassword = string.Empty;
                                     return;
                                 }
                             }
