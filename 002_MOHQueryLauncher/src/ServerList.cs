@@ -2082,6 +2082,10 @@ namespace MOHQueryLauncher
             if (this.MOHAAFavoriteIPs.Contains(p))
             {
                 this.MOHAAFavoriteIPs.Remove(p);
+                if (this.MOHAAFavoriteIPs.Count == 0)
+                {
+                    File.Delete(this.favoriteServerListFile);
+                }
             }
         }
 
