@@ -2419,6 +2419,7 @@ namespace MOHQueryLauncher
                     num2--;
                 }
             }
+            ping.Dispose();
             if (num2 == 0)
             {
                 return 999.0;
