@@ -3339,6 +3339,7 @@ namespace MOHQueryLauncher
                 File.WriteAllText(this.qTrackerServersListMOHAAFile, this.getQTrackerMOHAAServerList());
                 File.WriteAllText(this.qTrackerServersListMOHSHFile, this.getQTrackerMOHSHServerList());
                 File.WriteAllText(this.qTrackerServersListMOHBTFile, this.getQTrackerMOHBTServerList());
+                File.WriteAllText(this.qTrackerServersListMOHPAFile, this.getQTrackerMOHPAServerList());
                 int num2 = 0;
                 string text = this.getWebSocketServiceURL();
                 int num3 = 0;
