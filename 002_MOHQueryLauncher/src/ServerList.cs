@@ -3452,6 +3452,11 @@ namespace MOHQueryLauncher
                             if (Convert.ToInt32(array[i]) > Convert.ToInt32(array2[i]))
                             {
                                 num++;
+                                break;
+                            }
+                            if (Convert.ToInt32(array[i]) < Convert.ToInt32(array2[i]))
+                            {
+                                break;
                             }
                         }
                     }
