@@ -3551,6 +3551,10 @@ namespace MOHQueryLauncher
             }
             catch
             {
+                if (File.Exists(this.baseServerListFile))
+                {
+                    result = File.ReadAllText(this.baseServerListFile);
+                }
             }
             return result;
         }
@@ -3569,6 +3573,10 @@ namespace MOHQueryLauncher
             }
             catch
             {
+                if (File.Exists(this.qTrackerServersListMOHAAFile))
+                {
+                    result = File.ReadAllText(this.qTrackerServersListMOHAAFile);
+                }
             }
             return result;
         }
@@ -3587,6 +3595,10 @@ namespace MOHQueryLauncher
             }
             catch
             {
+                if (File.Exists(this.qTrackerServersListMOHSHFile))
+                {
+                    result = File.ReadAllText(this.qTrackerServersListMOHSHFile);
+                }
             }
             return result;
         }
@@ -3605,6 +3617,10 @@ namespace MOHQueryLauncher
             }
             catch
             {
+                if (File.Exists(this.qTrackerServersListMOHBTFile))
+                {
+                    result = File.ReadAllText(this.qTrackerServersListMOHBTFile);
+                }
             }
             return result;
         }
@@ -3623,6 +3639,10 @@ namespace MOHQueryLauncher
             }
             catch
             {
+                if (File.Exists(this.qTrackerServersListMOHPAFile))
+                {
+                    result = File.ReadAllText(this.qTrackerServersListMOHPAFile);
+                }
             }
             return result;
         }
