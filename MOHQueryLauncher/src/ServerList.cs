@@ -177,7 +177,7 @@ namespace MOHQueryLauncher
         private BackgroundWorker fifthIteration = new BackgroundWorker();
         private BackgroundWorker sixthIteration = new BackgroundWorker();
         private BackgroundWorker initialLoader = new BackgroundWorker();
-        private BackgroundWorker eigthIteration = new BackgroundWorker();
+        private BackgroundWorker eighthIteration = new BackgroundWorker();
         private BackgroundWorker seventhIteration = new BackgroundWorker();
         private BackgroundWorker Itr9 = new BackgroundWorker();
         private BackgroundWorker Itr10 = new BackgroundWorker();
@@ -1361,7 +1361,7 @@ namespace MOHQueryLauncher
 
         private void firstIteration_DoWork(object sender, DoWorkEventArgs e)
         {
-            this.queryManualServersInInterations(0, this.numThreads);
+            this.queryManualServersInIterations(0, this.numThreads);
         }
 
         private void lastIteration_DoWork(object sender, DoWorkEventArgs e)
@@ -1369,13 +1369,13 @@ namespace MOHQueryLauncher
             int num = (int)e.Argument;
             int num2 = this.numThreads * (num + 1);
             num2 += this.totalManualCount - num2;
-            this.queryManualServersInInterations(this.numThreads * num, num2);
+            this.queryManualServersInIterations(this.numThreads * num, num2);
         }
 
         private void genItr_DoWork(object sender, DoWorkEventArgs e)
         {
             int num = (int)e.Argument;
-            this.queryManualServersInInterations(this.numThreads * num, this.numThreads * (num + 1));
+            this.queryManualServersInIterations(this.numThreads * num, this.numThreads * (num + 1));
         }
 
         private void queryWebSocketServer_DoWork(object sender, DoWorkEventArgs e)
@@ -1516,11 +1516,11 @@ namespace MOHQueryLauncher
                     this.EnableButton("filter");
                     this.writeToLogfile("Queried all " + this.totalServers + " Medal of Honor servers!\n", 1);
                 }
-                this.ManiuplateProgressBarPercentage(num2);
+                this.ManipulateProgressBarPercentage(num2);
             }
             else
             {
-                this.ManiuplateProgressBarPercentage(0);
+                this.ManipulateProgressBarPercentage(0);
             }
             this.SetTotalServersToQueryText("Querying " + this.totalServers + " Server(s)");
             this.SetQueriedServersText("Queried " + this.serversQueried.ToString() + " Server(s)");
@@ -1540,13 +1540,13 @@ namespace MOHQueryLauncher
                     {
                         num = 99;
                     }
-                    this.ManiuplateProgressBarPercentage(num);
+                    this.ManipulateProgressBarPercentage(num);
                     this.SetQueriedServersText("Queried " + this.serversQueried.ToString() + " Server(s)");
                     this.SetTotalServersToQueryText("Querying " + this.totalServers.ToString() + " Server(s)");
                     this.SetTotalOnlineServersText("Servers Online and Shown By Options: " + this.serversOnline.ToString());
                 }
             }
-            this.ManiuplateProgressBarPercentage(100);
+            this.ManipulateProgressBarPercentage(100);
         }
 
         private void refreshServ_DoWork(object sender, DoWorkEventArgs e)
@@ -2023,7 +2023,7 @@ namespace MOHQueryLauncher
             this.SetQueriedServersText("Queried " + this.serversQueried.ToString() + " Server(s)");
             this.SetTotalOnlineServersText("Servers Online and Shown By Options: " + this.serversOnline.ToString());
             this.SetTotalPlayersOnline("Total Players Online: " + this.totalPlayers.ToString());
-            this.ManiuplateProgressBarPercentage(0);
+            this.ManipulateProgressBarPercentage(0);
             this.ClearAllGridData();
         }
 
@@ -2069,7 +2069,7 @@ namespace MOHQueryLauncher
 
         private bool NoBackgroundWorkersBusy()
         {
-            bool flag = this.firstIteration.IsBusy || this.secondIteration.IsBusy || this.thirdIteration.IsBusy || this.fourthIteration.IsBusy || this.fifthIteration.IsBusy || this.sixthIteration.IsBusy || this.seventhIteration.IsBusy || this.eigthIteration.IsBusy || this.Itr9.IsBusy || this.Itr10.IsBusy || this.Itr11.IsBusy || this.Itr12.IsBusy || this.Itr13.IsBusy || this.Itr14.IsBusy || this.Itr15.IsBusy || this.Itr16.IsBusy;
+            bool flag = this.firstIteration.IsBusy || this.secondIteration.IsBusy || this.thirdIteration.IsBusy || this.fourthIteration.IsBusy || this.fifthIteration.IsBusy || this.sixthIteration.IsBusy || this.seventhIteration.IsBusy || this.eighthIteration.IsBusy || this.Itr9.IsBusy || this.Itr10.IsBusy || this.Itr11.IsBusy || this.Itr12.IsBusy || this.Itr13.IsBusy || this.Itr14.IsBusy || this.Itr15.IsBusy || this.Itr16.IsBusy;
             if (flag)
             {
                 return false;
@@ -2644,15 +2644,15 @@ namespace MOHQueryLauncher
                 this.seventhIteration = new BackgroundWorker();
                 this.seventhIteration.DoWork += new DoWorkEventHandler(this.genItr_DoWork);
                 this.seventhIteration.RunWorkerAsync(6);
-                this.eigthIteration = new BackgroundWorker();
-                this.eigthIteration.DoWork += new DoWorkEventHandler(this.lastIteration_DoWork);
-                this.eigthIteration.RunWorkerAsync(7);
+                this.eighthIteration = new BackgroundWorker();
+                this.eighthIteration.DoWork += new DoWorkEventHandler(this.lastIteration_DoWork);
+                this.eighthIteration.RunWorkerAsync(7);
                 return;
             }
-            this.queryManualServersInInterations(0, this.totalManualCount);
+            this.queryManualServersInIterations(0, this.totalManualCount);
         }
 
-        public void queryManualServersInInterations(int start, int length)
+        public void queryManualServersInIterations(int start, int length)
         {
             for (int i = start; i < length; i++)
             {
@@ -3272,11 +3272,11 @@ namespace MOHQueryLauncher
             this.InvokeEx((f) => f.numQueriedLabel.Text = text);
         }
 
-        private void ManiuplateDataGrid()
+        private void ManipulateDataGrid()
         {
             if (this.DataGrid.InvokeRequired)
             {
-                ServerList.ManipulateDataGridCallback method = new ServerList.ManipulateDataGridCallback(this.ManiuplateDataGrid);
+                ServerList.ManipulateDataGridCallback method = new ServerList.ManipulateDataGridCallback(this.ManipulateDataGrid);
                 base.Invoke(method);
                 return;
             }
@@ -3302,7 +3302,7 @@ namespace MOHQueryLauncher
             this.addRecordToGrid(Server, -1);
         }
 
-        private void ManiuplateProgressBarPercentage(int percent)
+        private void ManipulateProgressBarPercentage(int percent)
         {
             if (percent < 0)
             {
