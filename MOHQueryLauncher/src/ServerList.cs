@@ -153,15 +153,15 @@ namespace MOHQueryLauncher
         private TimeSpan diff;
         public string columnPreferencesFile = "";
         public int favoriteColumn = 0;
-        public int CColumn = 1;
+        public int countryColumn = 1;
         public int statusColumn = 2;
         public int gameIconColumn = 3;
         public int ipColumn = 5;
         public int playersColumn = 8;
-        public int portColumn = 9;
+        public int pingColumn = 9;
         public int refreshColumn = 10;
         public int joinColumn = 11;
-        public int joinWithPass = 12;
+        public int joinWithPassColumn = 12;
         public string logFile = "";
         public string selectedGameToLaunch = "";
         public string gridFont = "";
@@ -1101,7 +1101,7 @@ namespace MOHQueryLauncher
                         }
                         else
                         {
-                            if (e.ColumnIndex == this.joinWithPass)
+                            if (e.ColumnIndex == this.joinWithPassColumn)
                             {
                                 int rowIndex = e.RowIndex;
                                 string serverIp = "";
@@ -1127,7 +1127,7 @@ namespace MOHQueryLauncher
             {
                 if (this.selectedGridRow == -1)
                 {
-                    if (e.ColumnIndex == this.CColumn)
+                    if (e.ColumnIndex == this.countryColumn)
                     {
                         this.countrySort *= -1;
                         if (this.countrySort > 0)

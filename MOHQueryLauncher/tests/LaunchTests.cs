@@ -40,7 +40,7 @@ namespace MOHQueryLauncher.Tests
             {
                 UI.ShowServers(serverList, UI.Server("203.0.113.1:12203", "A", ServerList.AA, "US"));
 
-                UI.AnswerModals(() => UI.ClickCell(serverList, serverList.joinWithPass, 0), dialog =>
+                UI.AnswerModals(() => UI.ClickCell(serverList, serverList.joinWithPassColumn, 0), dialog =>
                 {
                     UI.Find<TextBox>(dialog, "passwordTxt").Text = "hunter2";
                     UI.Find<Button>(dialog, "okButton").PerformClick();
@@ -48,7 +48,7 @@ namespace MOHQueryLauncher.Tests
                 Assert.Equal("MOHAA.exe +connect 203.0.113.1:12203 +set password hunter2\n", sandbox.WaitForLaunches(1));
 
                 string offered = null;
-                UI.AnswerModals(() => UI.ClickCell(serverList, serverList.joinWithPass, 0), dialog =>
+                UI.AnswerModals(() => UI.ClickCell(serverList, serverList.joinWithPassColumn, 0), dialog =>
                 {
                     offered = UI.Find<TextBox>(dialog, "passwordTxt").Text;
                     UI.Find<Button>(dialog, "cancelButton").PerformClick();

@@ -23,9 +23,9 @@ namespace MOHQueryLauncher.Tests
                 MOHAAServer canada = UI.Server("203.0.113.3:12203", "C", ServerList.BT, "CA");
                 DataGridView grid = UI.ShowServers(serverList, germany, australia, canada);
 
-                UI.ClickCell(serverList, serverList.CColumn, -1);
+                UI.ClickCell(serverList, serverList.countryColumn, -1);
                 Assert.Equal(new[] { "203.0.113.2:12203", "203.0.113.3:12203", "203.0.113.1:12203" }, UI.Addresses(serverList, grid));
-                UI.ClickCell(serverList, serverList.CColumn, -1);
+                UI.ClickCell(serverList, serverList.countryColumn, -1);
                 Assert.Equal(new[] { "203.0.113.1:12203", "203.0.113.3:12203", "203.0.113.2:12203" }, UI.Addresses(serverList, grid));
                 UI.ClickCell(serverList, serverList.gameIconColumn, -1);
                 Assert.Equal(new[] { "203.0.113.1:12203", "203.0.113.3:12203", "203.0.113.2:12203" }, UI.Addresses(serverList, grid));
