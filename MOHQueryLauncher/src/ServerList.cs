@@ -1048,8 +1048,7 @@ namespace MOHQueryLauncher
                 {
                     if (e.RowIndex >= 0)
                     {
-                        int row = e.RowIndex;
-                        this.startMOHAA(row);
+                        this.startMOHAA(e.RowIndex);
                         return;
                     }
                 }
@@ -1196,28 +1195,27 @@ namespace MOHQueryLauncher
                 if (mOHAAServer != null)
                 {
                     string version = mOHAAServer.Version;
-                    string text;
-                    if ((text = version) != null)
+                    if (version != null)
                     {
-                        if (text == "mohaa")
+                        if (version == "mohaa")
                         {
                             binaryPath = MOHAAPath + "\\MOHAA.exe";
                             this.launchMOHAA(binaryPath, ConnectTo);
                             return;
                         }
-                        if (text == "mohsh")
+                        if (version == "mohsh")
                         {
                             binaryPath = MOHAAPath + "\\moh_spearhead.exe";
                             this.launchMOHAA(binaryPath, ConnectTo);
                             return;
                         }
-                        if (text == "mohbt")
+                        if (version == "mohbt")
                         {
                             binaryPath = MOHAAPath + "\\moh_breakthrough.exe";
                             this.launchMOHAA(binaryPath, ConnectTo);
                             return;
                         }
-                        if (text == "mohpa")
+                        if (version == "mohpa")
                         {
                             binaryPath = MOHPAPath + "\\mohpa.exe";
                             this.launchMOHAA(binaryPath, ConnectTo);
@@ -1410,8 +1408,7 @@ namespace MOHQueryLauncher
             {
                 if (ValidationHelper.IsValidIP(text2) && ValidationHelper.IsValidPort(text3))
                 {
-                    MOHAAServer mOHAAServer = new MOHAAServer();
-                    mOHAAServer = this.queryAServer(text);
+                    MOHAAServer mOHAAServer = this.queryAServer(text);
                     if (mOHAAServer.ServerName != null && mOHAAServer.ServerName != string.Empty)
                     {
                         AddToOnlineServers();
@@ -1447,8 +1444,7 @@ namespace MOHQueryLauncher
                     {
                         if (this.showPrivateServers == 1)
                         {
-                            MOHAAServer mOHAAServer2 = new MOHAAServer();
-                            mOHAAServer2 = this.queryAServer(text);
+                            MOHAAServer mOHAAServer2 = this.queryAServer(text);
                             if (mOHAAServer2.ServerName != null && mOHAAServer2.ServerName != string.Empty)
                             {
                                 AddToOnlineServers();
@@ -2069,8 +2065,7 @@ namespace MOHQueryLauncher
 
         private bool NoBackgroundWorkersBusy()
         {
-            bool flag = this.firstIteration.IsBusy || this.secondIteration.IsBusy || this.thirdIteration.IsBusy || this.fourthIteration.IsBusy || this.fifthIteration.IsBusy || this.sixthIteration.IsBusy || this.seventhIteration.IsBusy || this.eighthIteration.IsBusy || this.Itr9.IsBusy || this.Itr10.IsBusy || this.Itr11.IsBusy || this.Itr12.IsBusy || this.Itr13.IsBusy || this.Itr14.IsBusy || this.Itr15.IsBusy || this.Itr16.IsBusy;
-            if (flag)
+            if (this.firstIteration.IsBusy || this.secondIteration.IsBusy || this.thirdIteration.IsBusy || this.fourthIteration.IsBusy || this.fifthIteration.IsBusy || this.sixthIteration.IsBusy || this.seventhIteration.IsBusy || this.eighthIteration.IsBusy || this.Itr9.IsBusy || this.Itr10.IsBusy || this.Itr11.IsBusy || this.Itr12.IsBusy || this.Itr13.IsBusy || this.Itr14.IsBusy || this.Itr15.IsBusy || this.Itr16.IsBusy)
             {
                 return false;
             }
@@ -2424,7 +2419,7 @@ namespace MOHQueryLauncher
             {
                 return 999.0;
             }
-            return (double)(num / (long)num2);
+            return num / num2;
         }
 
         private void addRecordToGrid(MOHAAServer MOHServer, int row = -1)
@@ -2705,7 +2700,7 @@ namespace MOHQueryLauncher
                 {
                     List<MOHAAServer> list = (
                         from c in this.MOHAAServers
-                        where c.Version.ToString().ToLower() == gameFilter
+                        where c.Version.ToLower() == gameFilter
                         select c).ToList<MOHAAServer>();
                     this.buildUIList(list);
                     return;
@@ -2826,8 +2821,7 @@ namespace MOHQueryLauncher
         {
             if (this.useLogFile == 1)
             {
-                object syncObject = _syncObject;
-                lock (syncObject)
+                lock (_syncObject)
                 {
                     using (StreamWriter streamWriter = File.AppendText(this.logFile))
                     {
@@ -3093,16 +3087,15 @@ namespace MOHQueryLauncher
 
         private void ManipulateCheckbox(string game)
         {
-            string text;
-            if ((text = game) != null)
+            if (game != null)
             {
-                if (!(text == "mohaa"))
+                if (game != "mohaa")
                 {
-                    if (!(text == "mohsh"))
+                    if (game != "mohsh")
                     {
-                        if (!(text == "mohbt"))
+                        if (game != "mohbt")
                         {
-                            if (!(text == "mohpa"))
+                            if (game != "mohpa")
                             {
                                 return;
                             }
@@ -3128,20 +3121,19 @@ namespace MOHQueryLauncher
 
         private void AddItemToComboBox(string game)
         {
-            string text;
-            if ((text = game) != null)
+            if (game != null)
             {
-                if (!(text == "mohaa"))
+                if (game != "mohaa")
                 {
-                    if (!(text == "mohsh"))
+                    if (game != "mohsh")
                     {
-                        if (!(text == "mohbt"))
+                        if (game != "mohbt")
                         {
-                            if (!(text == "mohpa"))
+                            if (game != "mohpa")
                             {
-                                if (!(text == "clear"))
+                                if (game != "clear")
                                 {
-                                    if (text == "all")
+                                    if (game == "all")
                                     {
                                         this.InvokeEx((f) => f.gameComboBox.Items.Add("All"));
                                     }
@@ -3196,10 +3188,9 @@ namespace MOHQueryLauncher
 
         private void ManipulateDDListIndex(string cBox, string selectIndex)
         {
-            string text;
-            if ((text = cBox) != null)
+            if (cBox != null)
             {
-                if (!(text == "gameBox"))
+                if (cBox != "gameBox")
                 {
                     return;
                 }
@@ -3231,8 +3222,7 @@ namespace MOHQueryLauncher
 
         private void EnableButton(string game)
         {
-            string text = game;
-            switch(text)
+            switch (game)
 			{
                 case "mohaa":
                     this.InvokeEx((f) => f.launchMOHAAButton.Enabled = true);
@@ -3358,10 +3348,9 @@ namespace MOHQueryLauncher
                 if (webVersion != null && webVersion != string.Empty && version != null && version != string.Empty && this.compareVersion(webVersion, version) > 0)
                 {
                     DialogResult dialogResult = MessageBox.Show("An updated version of Medal of Honor Query Launcher exists.  Get it now?", "Update Available", MessageBoxButtons.YesNo, MessageBoxIcon.Question);
-                    DialogResult dialogResult2 = dialogResult;
-                    if (dialogResult2 != DialogResult.Yes)
+                    if (dialogResult != DialogResult.Yes)
                     {
-                        if (dialogResult2 == DialogResult.No)
+                        if (dialogResult == DialogResult.No)
                         {
                             num2++;
                         }
