@@ -865,12 +865,12 @@ namespace MOHQueryLauncher
         {
             int rowIndex = this.DataGrid.SelectedCells[0].RowIndex;
             string serverIP = this.DataGrid.Rows[rowIndex].Cells[this.ipColumn].Value.ToString();
-            MOHAAServer mOHAAServer = (from c in this.MOHAAServers
+            MOHAAServer server = (from c in this.MOHAAServers
                                        where c.ServerIPAndPort == serverIP
                                        select c).First<MOHAAServer>();
-            if (!mOHAAServer.Players.ToString().StartsWith("0"))
+            if (!server.Players.ToString().StartsWith("0"))
             {
-                ShowPlayers showPlayers = new ShowPlayers(mOHAAServer);
+                ShowPlayers showPlayers = new ShowPlayers(server);
                 showPlayers.ShowDialog();
                 return;
             }
@@ -1065,10 +1065,10 @@ namespace MOHQueryLauncher
                                 if (this.DataGrid.Rows[row2].Cells[this.ipColumn].Value != null)
                                 {
                                     string serverIP = this.DataGrid.Rows[row2].Cells[this.ipColumn].Value.ToString();
-                                    MOHAAServer mOHAAServer = this.queryAServer(serverIP);
+                                    MOHAAServer server = this.queryAServer(serverIP);
                                     this.DataGrid.Rows.RemoveAt(row2);
-                                    this.getStarImage(mOHAAServer);
-                                    this.addRecordToGrid(mOHAAServer, row2);
+                                    this.getStarImage(server);
+                                    this.addRecordToGrid(server, row2);
                                     return;
                                 }
                             }
@@ -1188,13 +1188,13 @@ namespace MOHQueryLauncher
             {
                 string binaryPath = "";
                 string ConnectTo = this.DataGrid.Rows[row].Cells[this.ipColumn].Value.ToString();
-                MOHAAServer mOHAAServer = (
+                MOHAAServer server = (
                     from c in this.MOHAAServers
                     where c.ServerIPAndPort == ConnectTo
                     select c).FirstOrDefault<MOHAAServer>();
-                if (mOHAAServer != null)
+                if (server != null)
                 {
-                    string version = mOHAAServer.Version;
+                    string version = server.Version;
                     if (version != null)
                     {
                         if (version == "mohaa")
@@ -1364,16 +1364,16 @@ namespace MOHQueryLauncher
 
         private void lastIteration_DoWork(object sender, DoWorkEventArgs e)
         {
-            int num = (int)e.Argument;
-            int num2 = this.numThreads * (num + 1);
-            num2 += this.totalManualCount - num2;
-            this.queryManualServersInIterations(this.numThreads * num, num2);
+            int iteration = (int)e.Argument;
+            int end = this.numThreads * (iteration + 1);
+            end += this.totalManualCount - end;
+            this.queryManualServersInIterations(this.numThreads * iteration, end);
         }
 
         private void genItr_DoWork(object sender, DoWorkEventArgs e)
         {
-            int num = (int)e.Argument;
-            this.queryManualServersInIterations(this.numThreads * num, this.numThreads * (num + 1));
+            int iteration = (int)e.Argument;
+            this.queryManualServersInIterations(this.numThreads * iteration, this.numThreads * (iteration + 1));
         }
 
         private void queryWebSocketServer_DoWork(object sender, DoWorkEventArgs e)
@@ -1394,35 +1394,35 @@ namespace MOHQueryLauncher
 
         private void queryServer_DoWork(object sender, DoWorkEventArgs e)
         {
-            string text = e.Argument.ToString();
-            string text2 = "";
-            string text3 = "";
-            if (text.IndexOf(':') != -1)
+            string address = e.Argument.ToString();
+            string ip = "";
+            string port = "";
+            if (address.IndexOf(':') != -1)
             {
-                string[] array = text.Split(new char[] { ':' });
-                text2 = array[0];
-                text3 = array[1];
+                string[] parts = address.Split(new char[] { ':' });
+                ip = parts[0];
+                port = parts[1];
             }
 
             try
             {
-                if (ValidationHelper.IsValidIP(text2) && ValidationHelper.IsValidPort(text3))
+                if (ValidationHelper.IsValidIP(ip) && ValidationHelper.IsValidPort(port))
                 {
-                    MOHAAServer mOHAAServer = this.queryAServer(text);
-                    if (mOHAAServer.ServerName != null && mOHAAServer.ServerName != string.Empty)
+                    MOHAAServer server = this.queryAServer(address);
+                    if (server.ServerName != null && server.ServerName != string.Empty)
                     {
                         AddToOnlineServers();
                     }
                     if (this.gameToQueryOnly != string.Empty)
                     {
-                        if (this.gameToQueryOnly == ALL || mOHAAServer.Version == this.gameToQueryOnly)
+                        if (this.gameToQueryOnly == ALL || server.Version == this.gameToQueryOnly)
                         {
                             lock (_syncObject)
                             {
-                                this.MOHAAServers.Add(mOHAAServer);
+                                this.MOHAAServers.Add(server);
                             }
-                            this.AddToTotalPlayersOnline(mOHAAServer.NumPlayers);
-                            this.AddServerRecordDataGrid(mOHAAServer);
+                            this.AddToTotalPlayersOnline(server.NumPlayers);
+                            this.AddServerRecordDataGrid(server);
                         }
                     }
                     else
@@ -1431,34 +1431,34 @@ namespace MOHQueryLauncher
                         {
                             lock (_syncObject)
                             {
-                                this.MOHAAServers.Add(mOHAAServer);
+                                this.MOHAAServers.Add(server);
                             }
-                            this.AddToTotalPlayersOnline(mOHAAServer.NumPlayers);
-                            this.AddServerRecordDataGrid(mOHAAServer);
+                            this.AddToTotalPlayersOnline(server.NumPlayers);
+                            this.AddServerRecordDataGrid(server);
                         }
                     }
                 }
                 else
                 {
-                    if (ValidationHelper.genericIPValidator(text2) && ValidationHelper.IsValidPort(text3))
+                    if (ValidationHelper.genericIPValidator(ip) && ValidationHelper.IsValidPort(port))
                     {
                         if (this.showPrivateServers == 1)
                         {
-                            MOHAAServer mOHAAServer2 = this.queryAServer(text);
-                            if (mOHAAServer2.ServerName != null && mOHAAServer2.ServerName != string.Empty)
+                            MOHAAServer server = this.queryAServer(address);
+                            if (server.ServerName != null && server.ServerName != string.Empty)
                             {
                                 AddToOnlineServers();
                             }
                             if (this.gameToQueryOnly != string.Empty)
                             {
-                                if (this.gameToQueryOnly == ALL || mOHAAServer2.Version == this.gameToQueryOnly)
+                                if (this.gameToQueryOnly == ALL || server.Version == this.gameToQueryOnly)
                                 {
                                     lock (_syncObject)
                                     {
-                                        this.MOHAAServers.Add(mOHAAServer2);
+                                        this.MOHAAServers.Add(server);
                                     }
-                                    this.AddToTotalPlayersOnline(mOHAAServer2.NumPlayers);
-                                    this.AddServerRecordDataGrid(mOHAAServer2);
+                                    this.AddToTotalPlayersOnline(server.NumPlayers);
+                                    this.AddServerRecordDataGrid(server);
                                 }
                             }
                             else
@@ -1467,10 +1467,10 @@ namespace MOHQueryLauncher
                                 {
                                     lock (_syncObject)
                                     {
-                                        this.MOHAAServers.Add(mOHAAServer2);
+                                        this.MOHAAServers.Add(server);
                                     }
-                                    this.AddToTotalPlayersOnline(mOHAAServer2.NumPlayers);
-                                    this.AddServerRecordDataGrid(mOHAAServer2);
+                                    this.AddToTotalPlayersOnline(server.NumPlayers);
+                                    this.AddServerRecordDataGrid(server);
                                 }
                             }
                         }
@@ -1492,7 +1492,7 @@ namespace MOHQueryLauncher
                 this.writeToLogfile(string.Concat(new object[]
 				{
 					"Failed to query ",
-					text,
+					address,
 					" due to an exception. Error: ",
 					ex,
 					"\n"
@@ -1501,18 +1501,18 @@ namespace MOHQueryLauncher
             AddToServersQueried();
             if (this.totalServers != 0)
             {
-                double num = this.serversQueried * 100 / this.totalServers;
-                int num2 = (int)Math.Floor(num);
-                if (num2 > 100)
+                double percentage = this.serversQueried * 100 / this.totalServers;
+                int percent = (int)Math.Floor(percentage);
+                if (percent > 100)
                 {
-                    num2 = 100;
+                    percent = 100;
                 }
-                if (num2 == 100)
+                if (percent == 100)
                 {
                     this.EnableButton("filter");
                     this.writeToLogfile("Queried all " + this.totalServers + " Medal of Honor servers!\n", 1);
                 }
-                this.ManipulateProgressBarPercentage(num2);
+                this.ManipulateProgressBarPercentage(percent);
             }
             else
             {
@@ -2029,22 +2029,22 @@ namespace MOHQueryLauncher
             {
                 this.refreshButton.Enabled = false;
                 this.refreshServerListToolStripMenuItem.Enabled = false;
-                int num = 0;
-                int num2 = 0;
-                string text = "";
+                int elapsed = 0;
+                int waitTime = 0;
+                string units = "";
                 if (this.oldCount > 100 && this.devDebugMode != 1)
                 {
-                    num = this.getDateDifferenceInMinutes();
-                    num2 = 4;
-                    text = "minutes";
+                    elapsed = this.getDateDifferenceInMinutes();
+                    waitTime = 4;
+                    units = "minutes";
                 }
                 else
                 {
-                    num = this.getDateDifferenceInSeconds();
-                    num2 = 10;
-                    text = "seconds";
+                    elapsed = this.getDateDifferenceInSeconds();
+                    waitTime = 10;
+                    units = "seconds";
                 }
-                if (num >= num2)
+                if (elapsed >= waitTime)
                 {
                     this.lastScanMinutes = DateTime.Now;
                     this.lastScan = DateTime.Now;
@@ -2054,7 +2054,7 @@ namespace MOHQueryLauncher
                 }
                 this.refreshButton.Enabled = true;
                 this.refreshServerListToolStripMenuItem.Enabled = true;
-                this.plsWait(num2, text);
+                this.plsWait(waitTime, units);
                 return;
             }
             else
@@ -2251,20 +2251,20 @@ namespace MOHQueryLauncher
         public List<MOHAAPlayer> parsePlayers(string p)
         {
             List<MOHAAPlayer> list = new List<MOHAAPlayer>();
-            string[] array = p.Split(new string[] { splitString }, StringSplitOptions.None);
-            for (int i = 0; i < array.Length; i++)
+            string[] entries = p.Split(new string[] { splitString }, StringSplitOptions.None);
+            for (int i = 0; i < entries.Length; i++)
             {
-                string text = array[i];
-                if (text != string.Empty)
+                string entry = entries[i];
+                if (entry != string.Empty)
                 {
                     Regex regex = new Regex("\\s");
-                    string[] array2 = regex.Split(text, 2);
-                    if (array2.Length == 2)
+                    string[] fields = regex.Split(entry, 2);
+                    if (fields.Length == 2)
                     {
-                        MOHAAPlayer mOHAAPlayer = new MOHAAPlayer();
-                        mOHAAPlayer.PlayerPing = Convert.ToInt32(array2[0]);
-                        mOHAAPlayer.PlayerName = array2[1].Replace("\"", "");
-                        list.Add(mOHAAPlayer);
+                        MOHAAPlayer player = new MOHAAPlayer();
+                        player.PlayerPing = Convert.ToInt32(fields[0]);
+                        player.PlayerName = fields[1].Replace("\"", "");
+                        list.Add(player);
                     }
                 }
             }
@@ -2274,7 +2274,7 @@ namespace MOHQueryLauncher
         public Dictionary<string, string> queryEachServer(string ServerIP, int ServerPort)
         {
             Dictionary<string, string> dictionary = new Dictionary<string, string>();
-            string text = string.Empty;
+            string response = string.Empty;
             this.writeToLogfile(string.Concat(new object[]
 			{
 				"Attempting to query Medal of Honor Server \"",
@@ -2283,50 +2283,50 @@ namespace MOHQueryLauncher
 				ServerPort,
 				"\"..."
 			}), 0);
-            text = QueryHelper.QueryServerGetStatus(ServerIP, ServerPort, "getstatus", true, this.queryTimeout, false);
-            if (text != string.Empty && !text.StartsWith(GenericHelper.getStartOfExceptionMessage()))
+            response = QueryHelper.QueryServerGetStatus(ServerIP, ServerPort, "getstatus", true, this.queryTimeout, false);
+            if (response != string.Empty && !response.StartsWith(GenericHelper.getStartOfExceptionMessage()))
             {
-                string[] array = text.Split(new string[]
+                string[] lines = response.Split(new string[]
 				{
 					"\r\n",
 					"\n"
 				}, StringSplitOptions.None);
-                if (array.Length > 1)
+                if (lines.Length > 1)
                 {
-                    List<string> list = array[1].Split(new char[]
+                    List<string> info = lines[1].Split(new char[]
 					{
 						'\\'
 					}).ToList<string>();
-                    string value = list[list.IndexOf("sv_maxclients") + 1];
-                    string value2 = list[list.IndexOf("version") + 1];
-                    string value3 = this.parseGameVersion(value2);
-                    string value4 = list[list.IndexOf("g_gametypestring") + 1];
-                    dictionary["GameType"] = value4;
-                    dictionary["Version"] = value3;
-                    int num = value.IndexOf(' ');
-                    if (num != -1)
+                    string maxClients = info[info.IndexOf("sv_maxclients") + 1];
+                    string versionText = info[info.IndexOf("version") + 1];
+                    string version = this.parseGameVersion(versionText);
+                    string gameType = info[info.IndexOf("g_gametypestring") + 1];
+                    dictionary["GameType"] = gameType;
+                    dictionary["Version"] = version;
+                    int spaceIndex = maxClients.IndexOf(' ');
+                    if (spaceIndex != -1)
                     {
-                        dictionary["MaxPlayers"] = value.Substring(0, num);
+                        dictionary["MaxPlayers"] = maxClients.Substring(0, spaceIndex);
                     }
                     else
                     {
-                        dictionary["MaxPlayers"] = value;
+                        dictionary["MaxPlayers"] = maxClients;
                     }
                     dictionary["MaxPlayers"] = Regex.Replace(dictionary["MaxPlayers"], "[^0-9]", "");
-                    dictionary["ServerName"] = list[list.IndexOf("sv_hostname") + 1];
-                    dictionary["MapName"] = list[list.IndexOf("mapname") + 1];
+                    dictionary["ServerName"] = info[info.IndexOf("sv_hostname") + 1];
+                    dictionary["MapName"] = info[info.IndexOf("mapname") + 1];
                 }
-                for (int i = 2; i < array.Length; i++)
+                for (int i = 2; i < lines.Length; i++)
                 {
-                    if (array[i] != string.Empty)
+                    if (lines[i] != string.Empty)
                     {
                         if (dictionary.ContainsKey("Players"))
                         {
-                            dictionary["Players"] = dictionary["Players"] + ServerList.splitString + array[i];
+                            dictionary["Players"] = dictionary["Players"] + ServerList.splitString + lines[i];
                         }
                         else
                         {
-                            dictionary["Players"] = array[i];
+                            dictionary["Players"] = lines[i];
                         }
                     }
                 }
@@ -2340,7 +2340,7 @@ namespace MOHQueryLauncher
 					":",
 					ServerPort,
 					"\"! ",
-					text
+					response
 				}), 0);
             }
             return dictionary;
@@ -2390,10 +2390,10 @@ namespace MOHQueryLauncher
 
         public static double PingTimeAverage(string host, int echoNum)
         {
-            long num = 0L;
+            long totalTime = 0L;
             int timeout = 1000;
             Ping ping = new Ping();
-            int num2 = echoNum;
+            int replies = echoNum;
             for (int i = 0; i < echoNum; i++)
             {
                 PingReply pingReply = ping.Send(host, timeout);
@@ -2402,24 +2402,24 @@ namespace MOHQueryLauncher
                     long roundtripTime = pingReply.RoundtripTime;
                     if (roundtripTime != 0L)
                     {
-                        num += roundtripTime;
+                        totalTime += roundtripTime;
                     }
                     else
                     {
-                        num2--;
+                        replies--;
                     }
                 }
                 else
                 {
-                    num2--;
+                    replies--;
                 }
             }
             ping.Dispose();
-            if (num2 == 0)
+            if (replies == 0)
             {
                 return 999.0;
             }
-            return num / num2;
+            return totalTime / replies;
         }
 
         private void addRecordToGrid(MOHAAServer MOHServer, int row = -1)
@@ -3320,8 +3320,8 @@ namespace MOHQueryLauncher
         {
             try
             {
-                int num = this.getLastDateOfUpdate();
-                if (num >= 1 || num == -1)
+                int daysSinceUpdate = this.getLastDateOfUpdate();
+                if (daysSinceUpdate >= 1 || daysSinceUpdate == -1)
                 {
                     File.WriteAllText(this.baseServerListFile, this.getBaseList());
                     File.WriteAllText(this.lastUpdatedLog, DateTime.Now.ToString());
@@ -3330,14 +3330,14 @@ namespace MOHQueryLauncher
                 File.WriteAllText(this.qTrackerServersListMOHSHFile, this.getQTrackerMOHSHServerList());
                 File.WriteAllText(this.qTrackerServersListMOHBTFile, this.getQTrackerMOHBTServerList());
                 File.WriteAllText(this.qTrackerServersListMOHPAFile, this.getQTrackerMOHPAServerList());
-                int num2 = 0;
-                string text = this.getWebSocketServiceURL();
-                int num3 = 0;
-                if (text != string.Empty && text != this.servicePath && text.IndexOf("ws://") != -1)
+                int declinedUpdates = 0;
+                string serviceURL = this.getWebSocketServiceURL();
+                int updates = 0;
+                if (serviceURL != string.Empty && serviceURL != this.servicePath && serviceURL.IndexOf("ws://") != -1)
                 {
-                    num3++;
-                    File.WriteAllText(this.serviceFile, text);
-                    this.servicePath = text;
+                    updates++;
+                    File.WriteAllText(this.serviceFile, serviceURL);
+                    this.servicePath = serviceURL;
                     if (skipAlerts == 0)
                     {
                         MessageBox.Show("The Reborn Master Server Service URL has been automatically updated. Please relaunch the application after the update process finishes (when informed).", "Master Server Address Update", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
@@ -3352,22 +3352,22 @@ namespace MOHQueryLauncher
                     {
                         if (dialogResult == DialogResult.No)
                         {
-                            num2++;
+                            declinedUpdates++;
                         }
                     }
                     else
                     {
-                        num3++;
+                        updates++;
                         Process.Start("https://updates.example/files/mohaa/MOHQueryInstaller.exe");
                         MessageBox.Show("Closing Medal of Honor Query Launcher to ensure successful reinstallation of the newer version. Please reinstall before relaunching this application.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                         base.Close();
                     }
                 }
-                if (num3 > 0)
+                if (updates > 0)
                 {
                     if (skipAlerts == 0)
                     {
-                        success success = new success("Update process has completed. " + num3.ToString() + " update(s) were installed successfully!");
+                        success success = new success("Update process has completed. " + updates.ToString() + " update(s) were installed successfully!");
                         success.ShowDialog();
                     }
                 }
@@ -3375,16 +3375,16 @@ namespace MOHQueryLauncher
                 {
                     if (skipAlerts == 0)
                     {
-                        string text2 = "";
-                        if (num2 > 0)
+                        string message = "";
+                        if (declinedUpdates > 0)
                         {
-                            text2 = "An updated version exists but was not selected for download.  No updates were downloaded!";
+                            message = "An updated version exists but was not selected for download.  No updates were downloaded!";
                         }
                         else
                         {
-                            text2 = "There are no updates at this time.  You are using the latest version of Medal of Honor Query Launcher.";
+                            message = "There are no updates at this time.  You are using the latest version of Medal of Honor Query Launcher.";
                         }
-                        MessageBox.Show(text2, "Updates Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                        MessageBox.Show(message, "Updates Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     }
                 }
             }
@@ -3421,29 +3421,29 @@ namespace MOHQueryLauncher
 
         private int compareVersion(string webVersion, string appVersion)
         {
-            int num = 0;
+            int result = 0;
             try
             {
                 if (webVersion.IndexOf('.') != -1 && appVersion.IndexOf('.') != -1)
                 {
-                    string[] array = webVersion.Split(new char[]
+                    string[] webParts = webVersion.Split(new char[]
 					{
 						'.'
 					});
-                    string[] array2 = appVersion.Split(new char[]
+                    string[] appParts = appVersion.Split(new char[]
 					{
 						'.'
 					});
-                    if (array.Length == 4 && array2.Length == 4)
+                    if (webParts.Length == 4 && appParts.Length == 4)
                     {
-                        for (int i = 0; i < array.Length; i++)
+                        for (int i = 0; i < webParts.Length; i++)
                         {
-                            if (Convert.ToInt32(array[i]) > Convert.ToInt32(array2[i]))
+                            if (Convert.ToInt32(webParts[i]) > Convert.ToInt32(appParts[i]))
                             {
-                                num++;
+                                result++;
                                 break;
                             }
-                            if (Convert.ToInt32(array[i]) < Convert.ToInt32(array2[i]))
+                            if (Convert.ToInt32(webParts[i]) < Convert.ToInt32(appParts[i]))
                             {
                                 break;
                             }
@@ -3454,7 +3454,7 @@ namespace MOHQueryLauncher
             catch
             {
             }
-            return num;
+            return result;
         }
 
         public string getWebVersion()
@@ -3647,19 +3647,19 @@ namespace MOHQueryLauncher
 
         private int Compare(object o1, object o2)
         {
-            string text = o1.ToString();
-            string text2 = o2.ToString();
-            if (text.IndexOf('/') != -1)
+            string players1 = o1.ToString();
+            string players2 = o2.ToString();
+            if (players1.IndexOf('/') != -1)
             {
-                text = text.Substring(0, text.IndexOf('/'));
+                players1 = players1.Substring(0, players1.IndexOf('/'));
             }
-            if (text2.IndexOf('/') != -1)
+            if (players2.IndexOf('/') != -1)
             {
-                text2 = text2.Substring(0, text2.IndexOf('/'));
+                players2 = players2.Substring(0, players2.IndexOf('/'));
             }
-            int num = Convert.ToInt32(text);
-            int num2 = Convert.ToInt32(text2);
-            return num.CompareTo(num2);
+            int count1 = Convert.ToInt32(players1);
+            int count2 = Convert.ToInt32(players2);
+            return count1.CompareTo(count2);
         }
 
         private delegate void ManipulateDataGridCallback();
