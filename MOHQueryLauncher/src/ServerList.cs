@@ -823,22 +823,22 @@ namespace MOHQueryLauncher
 
         private void launchMOHSPButton_Click(object sender, EventArgs e)
         {
-            this.launchMOHAA(this.MOHAAPath + "\\moh_spearhead.exe", "");
+            this.launchMOHAA(this.MOHAAPath + "\\" + SHBinary, "");
         }
 
         private void launchMOHAAButton_Click(object sender, EventArgs e)
         {
-            this.launchMOHAA(this.MOHAAPath + "\\MOHAA.exe", "");
+            this.launchMOHAA(this.MOHAAPath + "\\" + AABinary, "");
         }
 
         private void launchMOHBRButton_Click(object sender, EventArgs e)
         {
-            this.launchMOHAA(this.MOHAAPath + "\\moh_breakthrough.exe", "");
+            this.launchMOHAA(this.MOHAAPath + "\\" + BTBinary, "");
         }
 
         private void launchMOHPAButton_Click(object sender, EventArgs e)
         {
-            this.launchMOHAA(this.MOHPAPath + "\\mohpa.exe", "");
+            this.launchMOHAA(this.MOHPAPath + "\\" + PABinary, "");
         }
 
         public void exitToolStripMenuItem_Click(object sender, EventArgs e)
@@ -1197,32 +1197,32 @@ namespace MOHQueryLauncher
                     string version = server.Version;
                     if (version != null)
                     {
-                        if (version == "mohaa")
+                        if (version == AA)
                         {
-                            binaryPath = MOHAAPath + "\\MOHAA.exe";
+                            binaryPath = MOHAAPath + "\\" + AABinary;
                             this.launchMOHAA(binaryPath, ConnectTo);
                             return;
                         }
-                        if (version == "mohsh")
+                        if (version == SH)
                         {
-                            binaryPath = MOHAAPath + "\\moh_spearhead.exe";
+                            binaryPath = MOHAAPath + "\\" + SHBinary;
                             this.launchMOHAA(binaryPath, ConnectTo);
                             return;
                         }
-                        if (version == "mohbt")
+                        if (version == BT)
                         {
-                            binaryPath = MOHAAPath + "\\moh_breakthrough.exe";
+                            binaryPath = MOHAAPath + "\\" + BTBinary;
                             this.launchMOHAA(binaryPath, ConnectTo);
                             return;
                         }
-                        if (version == "mohpa")
+                        if (version == PA)
                         {
-                            binaryPath = MOHPAPath + "\\mohpa.exe";
+                            binaryPath = MOHPAPath + "\\" + PABinary;
                             this.launchMOHAA(binaryPath, ConnectTo);
                             return;
                         }
                     }
-                    binaryPath = MOHAAPath + "\\MOHAA.exe";
+                    binaryPath = MOHAAPath + "\\" + AABinary;
                     this.launchMOHAA(binaryPath, ConnectTo);
                     return;
                 }
@@ -1235,7 +1235,7 @@ namespace MOHQueryLauncher
             if (File.Exists(mohBinaryPath))
             {
                 ProcessStartInfo processStartInfo = new ProcessStartInfo();
-                if (mohBinaryPath == MOHPAPath + "\\mohpa.exe")
+                if (mohBinaryPath == MOHPAPath + "\\" + PABinary)
                 {
                     processStartInfo.WorkingDirectory = MOHPAPath;
                 }
@@ -1278,25 +1278,25 @@ namespace MOHQueryLauncher
             pickGame.ShowDialog();
             if (this.selectedGameToLaunch != string.Empty)
             {
-                if (this.selectedGameToLaunch == "mohaa")
+                if (this.selectedGameToLaunch == AA)
                 {
-                    binaryPath = this.MOHAAPath + "\\MOHAA.exe";
+                    binaryPath = this.MOHAAPath + "\\" + AABinary;
                 }
-                else if (this.selectedGameToLaunch == "mohsh")
+                else if (this.selectedGameToLaunch == SH)
                 {
-                    binaryPath = this.MOHAAPath + "\\moh_spearhead.exe";
+                    binaryPath = this.MOHAAPath + "\\" + SHBinary;
                 }
-                else if (this.selectedGameToLaunch == "mohbt")
+                else if (this.selectedGameToLaunch == BT)
                 {
-                    binaryPath = this.MOHAAPath + "\\moh_breakthrough.exe";
+                    binaryPath = this.MOHAAPath + "\\" + BTBinary;
                 }
-                else if (this.selectedGameToLaunch == "mohpa")
+                else if (this.selectedGameToLaunch == PA)
                 {
-                    binaryPath = this.MOHPAPath + "\\mohpa.exe";
+                    binaryPath = this.MOHPAPath + "\\" + PABinary;
                 }
                 else
                 {
-                    binaryPath = this.MOHAAPath + "\\MOHAA.exe";
+                    binaryPath = this.MOHAAPath + "\\" + AABinary;
                 }
                 this.launchMOHAA(binaryPath, ConnectTo);
             }
@@ -1652,7 +1652,7 @@ namespace MOHQueryLauncher
 					{
 						','
 					});
-                    if (this.insideArrayBounds(0, array) && array[0] != string.Empty && File.Exists(array[0] + "\\MOHAA.exe"))
+                    if (this.insideArrayBounds(0, array) && array[0] != string.Empty && File.Exists(array[0] + "\\" + AABinary))
                     {
                         this.MOHAAPath = array[0];
                     }
@@ -1752,15 +1752,15 @@ namespace MOHQueryLauncher
                     {
                         this.gameToQueryOnly = array[13];
                     }
-                    if (this.insideArrayBounds(14, array) && array[14] != string.Empty && array[14] != null && File.Exists(array[14] + "\\mohpa.exe"))
+                    if (this.insideArrayBounds(14, array) && array[14] != string.Empty && array[14] != null && File.Exists(array[14] + "\\" + PABinary))
                     {
                         this.MOHPAPath = array[14];
                     }
                     if (this.gameToQueryOnly == string.Empty)
                     {
-                        this.gameToQueryOnly = "all";
+                        this.gameToQueryOnly = ALL;
                     }
-                    if (this.gameToQueryOnly != "all")
+                    if (this.gameToQueryOnly != ALL)
                     {
                         this.AddItemToComboBox("clear");
                         this.AddItemToComboBox(this.gameToQueryOnly);
@@ -1807,7 +1807,7 @@ namespace MOHQueryLauncher
                     }
                     streamReader3.Close();
                 }
-                if (File.Exists(this.qTrackerServersListMOHAAFile) && this.useQTracker == 1 && (this.gameToQueryOnly == "all" || this.gameToQueryOnly == "mohaa"))
+                if (File.Exists(this.qTrackerServersListMOHAAFile) && this.useQTracker == 1 && (this.gameToQueryOnly == ALL || this.gameToQueryOnly == AA))
                 {
                     if (this.fileEmpty(this.qTrackerServersListMOHAAFile))
                     {
@@ -1821,7 +1821,7 @@ namespace MOHQueryLauncher
                     }
                     streamReader4.Close();
                 }
-                if (File.Exists(this.qTrackerServersListMOHSHFile) && this.useQTracker == 1 && (this.gameToQueryOnly == "all" || this.gameToQueryOnly == "mohsh"))
+                if (File.Exists(this.qTrackerServersListMOHSHFile) && this.useQTracker == 1 && (this.gameToQueryOnly == ALL || this.gameToQueryOnly == SH))
                 {
                     if (this.fileEmpty(this.qTrackerServersListMOHSHFile))
                     {
@@ -1835,7 +1835,7 @@ namespace MOHQueryLauncher
                     }
                     streamReader5.Close();
                 }
-                if (File.Exists(this.qTrackerServersListMOHBTFile) && this.useQTracker == 1 && (this.gameToQueryOnly == "all" || this.gameToQueryOnly == "mohbt"))
+                if (File.Exists(this.qTrackerServersListMOHBTFile) && this.useQTracker == 1 && (this.gameToQueryOnly == ALL || this.gameToQueryOnly == BT))
                 {
                     if (this.fileEmpty(this.qTrackerServersListMOHBTFile))
                     {
@@ -1849,7 +1849,7 @@ namespace MOHQueryLauncher
                     }
                     streamReader6.Close();
                 }
-                if (File.Exists(this.qTrackerServersListMOHPAFile) && this.useQTracker == 1 && (this.gameToQueryOnly == "all" || this.gameToQueryOnly == "mohpa"))
+                if (File.Exists(this.qTrackerServersListMOHPAFile) && this.useQTracker == 1 && (this.gameToQueryOnly == ALL || this.gameToQueryOnly == PA))
                 {
                     if (this.fileEmpty(this.qTrackerServersListMOHPAFile))
                     {
@@ -1972,30 +1972,30 @@ namespace MOHQueryLauncher
         private void checkBoxesGamesInstalled()
         {
             this.AddItemToComboBox("clear");
-            this.AddItemToComboBox("all");
-            if (File.Exists(this.MOHAAPath + "\\MOHAA.exe"))
+            this.AddItemToComboBox(ALL);
+            if (File.Exists(this.MOHAAPath + "\\" + AABinary))
             {
-                this.ManipulateCheckbox("mohaa");
-                this.EnableButton("mohaa");
-                this.AddItemToComboBox("mohaa");
+                this.ManipulateCheckbox(AA);
+                this.EnableButton(AA);
+                this.AddItemToComboBox(AA);
             }
-            if (File.Exists(this.MOHAAPath + "\\moh_spearhead.exe"))
+            if (File.Exists(this.MOHAAPath + "\\" + SHBinary))
             {
-                this.ManipulateCheckbox("mohsh");
-                this.EnableButton("mohsh");
-                this.AddItemToComboBox("mohsh");
+                this.ManipulateCheckbox(SH);
+                this.EnableButton(SH);
+                this.AddItemToComboBox(SH);
             }
-            if (File.Exists(this.MOHAAPath + "\\moh_breakthrough.exe"))
+            if (File.Exists(this.MOHAAPath + "\\" + BTBinary))
             {
-                this.ManipulateCheckbox("mohbt");
-                this.EnableButton("mohbt");
-                this.AddItemToComboBox("mohbt");
+                this.ManipulateCheckbox(BT);
+                this.EnableButton(BT);
+                this.AddItemToComboBox(BT);
             }
-            if (File.Exists(this.MOHPAPath + "\\mohpa.exe"))
+            if (File.Exists(this.MOHPAPath + "\\" + PABinary))
             {
-                this.ManipulateCheckbox("mohpa");
-                this.EnableButton("mohpa");
-                this.AddItemToComboBox("mohpa");
+                this.ManipulateCheckbox(PA);
+                this.EnableButton(PA);
+                this.AddItemToComboBox(PA);
             }
             this.ManipulateDDListIndex("gameBox", this.gameToQueryOnly);
         }
@@ -2362,25 +2362,25 @@ namespace MOHQueryLauncher
             string result = "";
             if (version.IndexOf("Spearhead") != -1)
             {
-                result = "mohsh";
+                result = SH;
             }
             else
             {
                 if (version.IndexOf("Breakthrough") != -1)
                 {
-                    result = "mohbt";
+                    result = BT;
                 }
                 else
                 {
                     if (version.IndexOf("Allied Assault") != -1)
                     {
-                        result = "mohaa";
+                        result = AA;
                     }
                     else
                     {
                         if (version.IndexOf("Pacific Assault") != -1)
                         {
-                            result = "mohpa";
+                            result = PA;
                         }
                     }
                 }
@@ -2574,19 +2574,19 @@ namespace MOHQueryLauncher
             Image image = Resources.moh20;
             if (MOHServer.Version != null && MOHServer.Version != string.Empty)
             {
-                if (MOHServer.Version == "mohaa")
+                if (MOHServer.Version == AA)
                 {
                     image = Resources.moh20;
                 }
-                else if (MOHServer.Version == "mohsh")
+                else if (MOHServer.Version == SH)
                 {
                     image = Resources.mohsp20;
                 }
-                else if (MOHServer.Version == "mohbt")
+                else if (MOHServer.Version == BT)
                 {
                     image = Resources.mohbr20;
                 }
-                else if (MOHServer.Version == "mohpa")
+                else if (MOHServer.Version == PA)
                 {
                     image = Resources.mohpa20;
                 }
@@ -2729,19 +2729,19 @@ namespace MOHQueryLauncher
         {
             this.writeToLogfile("WebSocket connection successfully established to " + this.servicePath + "...", 1);
             this.writeToLogfile("Opening socket connection to Reborn Master Server...", 0);
-            if (this.gameToQueryOnly == "mohaa" || this.gameToQueryOnly == "all" || this.gameToQueryOnly == string.Empty)
+            if (this.gameToQueryOnly == AA || this.gameToQueryOnly == ALL || this.gameToQueryOnly == string.Empty)
             {
                 this.websocket.Send("getservers mohaa");
             }
-            if (this.gameToQueryOnly == "mohsh" || this.gameToQueryOnly == "all" || this.gameToQueryOnly == string.Empty)
+            if (this.gameToQueryOnly == SH || this.gameToQueryOnly == ALL || this.gameToQueryOnly == string.Empty)
             {
                 this.websocket.Send("getservers mohaas");
             }
-            if (this.gameToQueryOnly == "mohbt" || this.gameToQueryOnly == "all" || this.gameToQueryOnly == string.Empty)
+            if (this.gameToQueryOnly == BT || this.gameToQueryOnly == ALL || this.gameToQueryOnly == string.Empty)
             {
                 this.websocket.Send("getservers mohaab");
             }
-            if (this.gameToQueryOnly == "mohpa" || this.gameToQueryOnly == "all" || this.gameToQueryOnly == string.Empty)
+            if (this.gameToQueryOnly == PA || this.gameToQueryOnly == ALL || this.gameToQueryOnly == string.Empty)
             {
                 this.websocket.Send("getservers mohpa");
             }
@@ -3089,13 +3089,13 @@ namespace MOHQueryLauncher
         {
             if (game != null)
             {
-                if (game != "mohaa")
+                if (game != AA)
                 {
-                    if (game != "mohsh")
+                    if (game != SH)
                     {
-                        if (game != "mohbt")
+                        if (game != BT)
                         {
-                            if (game != "mohpa")
+                            if (game != PA)
                             {
                                 return;
                             }
@@ -3123,17 +3123,17 @@ namespace MOHQueryLauncher
         {
             if (game != null)
             {
-                if (game != "mohaa")
+                if (game != AA)
                 {
-                    if (game != "mohsh")
+                    if (game != SH)
                     {
-                        if (game != "mohbt")
+                        if (game != BT)
                         {
-                            if (game != "mohpa")
+                            if (game != PA)
                             {
                                 if (game != "clear")
                                 {
-                                    if (game == "all")
+                                    if (game == ALL)
                                     {
                                         this.InvokeEx((f) => f.gameComboBox.Items.Add("All"));
                                     }
@@ -3224,19 +3224,19 @@ namespace MOHQueryLauncher
         {
             switch (game)
 			{
-                case "mohaa":
+                case AA:
                     this.InvokeEx((f) => f.launchMOHAAButton.Enabled = true);
                     this.InvokeEx((f) => f.launchMOHAAButton.Visible = true);
                     break;
-                case "mohsh":
+                case SH:
                     this.InvokeEx((f) => f.launchMOHSPButton.Enabled = true);
                     this.InvokeEx((f) => f.launchMOHSPButton.Visible = true);
                     break;
-                case "mohbt":
+                case BT:
                     this.InvokeEx((f) => f.launchMOHBRButton.Enabled = true);
                     this.InvokeEx((f) => f.launchMOHBRButton.Visible = true);
                     break;
-                case "mohpa":
+                case PA:
                     this.InvokeEx((f) => f.launchMOHPAButton.Enabled = true);
                     this.InvokeEx((f) => f.launchMOHPAButton.Visible = true);
                     break;
@@ -3496,31 +3496,31 @@ namespace MOHQueryLauncher
         public string getBaseList()
         {
             string text = "https://serverlists.example/servlist/servers_merged.txt";
-            if (this.gameToQueryOnly == string.Empty || this.gameToQueryOnly == "all")
+            if (this.gameToQueryOnly == string.Empty || this.gameToQueryOnly == ALL)
             {
                 text = "https://serverlists.example/servlist/servers_merged.txt";
             }
             else
             {
-                if (this.gameToQueryOnly == "mohaa")
+                if (this.gameToQueryOnly == AA)
                 {
                     text = "https://serverlists.example/servlist/servers_aa.txt";
                 }
                 else
                 {
-                    if (this.gameToQueryOnly == "mohsh")
+                    if (this.gameToQueryOnly == SH)
                     {
                         text = "https://serverlists.example/servlist/servers_sh.txt";
                     }
                     else
                     {
-                        if (this.gameToQueryOnly == "mohbt")
+                        if (this.gameToQueryOnly == BT)
                         {
                             text = "https://serverlists.example/servlist/servers_bt.txt";
                         }
                         else
                         {
-                            if (this.gameToQueryOnly == "mohpa")
+                            if (this.gameToQueryOnly == PA)
                             {
                                 text = "https://serverlists.example/servlist/servers_pa.txt";
                             }
