@@ -2072,11 +2072,11 @@ namespace MOHQueryLauncher
             return true;
         }
 
-        private void removeFavorite(string p)
+        private void removeFavorite(string address)
         {
-            if (this.MOHAAFavoriteIPs.Contains(p))
+            if (this.MOHAAFavoriteIPs.Contains(address))
             {
-                this.MOHAAFavoriteIPs.Remove(p);
+                this.MOHAAFavoriteIPs.Remove(address);
                 if (this.MOHAAFavoriteIPs.Count == 0)
                 {
                     File.Delete(this.favoriteServerListFile);
@@ -2105,17 +2105,17 @@ namespace MOHQueryLauncher
             return false;
         }
 
-        private void AddFavorite(string p)
+        private void AddFavorite(string address)
         {
-            if (p.IndexOf(':') != -1)
+            if (address.IndexOf(':') != -1)
             {
-                string[] array = p.Split(new char[]
+                string[] array = address.Split(new char[]
 				{
 					':'
 				});
-                if (array.Length == 2 && !this.MOHAAFavoriteIPs.Contains(p) && ValidationHelper.genericIPValidator(array[0]))
+                if (array.Length == 2 && !this.MOHAAFavoriteIPs.Contains(address) && ValidationHelper.genericIPValidator(array[0]))
                 {
-                    this.MOHAAFavoriteIPs.Add(p);
+                    this.MOHAAFavoriteIPs.Add(address);
                 }
             }
         }
@@ -2158,10 +2158,10 @@ namespace MOHQueryLauncher
             }
         }
 
-        public MOHAAServer queryAServer(string ip)
+        public MOHAAServer queryAServer(string address)
         {
-            this.writeToLogfile("Beginning to build MOHAAServer Object using IP \"" + ip + "\"...", 0);
-            string[] array = ip.Split(new char[]
+            this.writeToLogfile("Beginning to build MOHAAServer Object using IP \"" + address + "\"...", 0);
+            string[] array = address.Split(new char[]
 			{
 				':'
 			});
@@ -2248,10 +2248,10 @@ namespace MOHQueryLauncher
             return MOHAAServer;
         }
 
-        public List<MOHAAPlayer> parsePlayers(string p)
+        public List<MOHAAPlayer> parsePlayers(string players)
         {
             List<MOHAAPlayer> list = new List<MOHAAPlayer>();
-            string[] entries = p.Split(new string[] { splitString }, StringSplitOptions.None);
+            string[] entries = players.Split(new string[] { splitString }, StringSplitOptions.None);
             for (int i = 0; i < entries.Length; i++)
             {
                 string entry = entries[i];
@@ -3404,15 +3404,15 @@ namespace MOHQueryLauncher
         public int getLastDateOfUpdate()
         {
             DateTime now = DateTime.Now;
-            DateTime t = default(DateTime);
-            string s = "";
+            DateTime lastUpdateTime = default(DateTime);
+            string lastUpdate = "";
             int result = -1;
             if (File.Exists(this.lastUpdatedLog))
             {
-                s = File.ReadAllText(this.lastUpdatedLog);
-                if (DateTime.TryParse(s, out t))
+                lastUpdate = File.ReadAllText(this.lastUpdatedLog);
+                if (DateTime.TryParse(lastUpdate, out lastUpdateTime))
                 {
-                    TimeSpan timeSpan = now - t;
+                    TimeSpan timeSpan = now - lastUpdateTime;
                     result = Math.Abs(timeSpan.Days);
                 }
             }
